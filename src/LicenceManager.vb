@@ -276,7 +276,7 @@ Public Class LicenceManager
             'Check auf Lizenz oder DemoLizenz 
             lizenz = encodeProductDescription(productDescription)
 
-            licensee = CStr(Registry.GetValue(REGKEY + "\" + lizenz, REG_VALUENAME_LICENSEE, ""))
+            licensee = CStr(Registry.GetValue(REGKEY + "\" + lizenz, REG_VALUENAME_LICENSEE, Nothing))
             seriennummer = CStr(Registry.GetValue(REGKEY + "\" + lizenz, REG_VALUENAME_USERDATA, ""))
 
             'prüft ob Schlüssel X noch gar nicht registriert wurde
