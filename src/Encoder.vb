@@ -98,6 +98,8 @@ Public Class Encoder
 
         Dim result As Licence
 
+        LicenceManager.iERROR = 0
+
         Try
             Dim strLicensee As String
             Dim licenceInfo As New UserData
@@ -183,7 +185,9 @@ Public Class Encoder
 
 
         Catch ex As Exception
-            LicenceManager.iERROR = 1005
+            If LicenceManager.iERROR = 0 Then
+                LicenceManager.iERROR = 1005
+            End If
             Throw New Exception("Runtime-Error decode")
 
         End Try
@@ -217,7 +221,7 @@ Public Class Encoder
     ''' <param name="data">Zu schreibender String</param>
     ''' <remarks>
     ''' Die Funktion schreibt den übergebenen String (data) in den Memorystream (memstream). Es 
-    ''' werden Länge (Data.Length) Bytes geschrieben. Vor dem Schreibvorgang wird die Position im Stream nicht verändert.
+    ''' werden alle Bytes des Strings (Encoding.Default) geschrieben. Vor dem Schreibvorgang wird die Position im Stream nicht verändert.
     ''' Es wird der Wert direkt hinter dem letzten Schreibvorgang geschrieben. 
     ''' Der Parameter memstream wird als Referenzparameter
     ''' übergeben, so daß die aufrufende Routine den geschriebenen Stream erhält.
@@ -227,7 +231,7 @@ Public Class Encoder
 
         buffer = System.Text.Encoding.Default.GetBytes(data)
 
-        For i = 0 To data.Length - 1
+        For i = 0 To buffer.Length - 1
             memStream.WriteByte(buffer(i))
         Next
 

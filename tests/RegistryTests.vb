@@ -32,18 +32,18 @@ Public Class RegistryTests
         Dim licensee As String = Nothing
         Dim lizenz As Licence = Nothing
 
-        Assert.True(LicenceManager.writeLicenceToReg(New Licence("Beispiel GmbH", user, "AB", product), ""))
+        Assert.True(LicenceManager.writeLicenceToReg(New Licence("Müller GmbH", user, "AB", product), ""))
 
         Dim read As Licence = LicenceManager.readLicenceFromReg(product)
-        Assert.Equal("Beispiel GmbH", read.getLicensee.TrimEnd())
+        Assert.Equal("Müller GmbH", read.getLicensee.TrimEnd())
         LicenceKeyTests.assertSameUser(user, read.getUserData)
 
         Assert.Equal(LicenceManager.enumRegState.VALID_REGISTRATION, LicenceManager.checkLicenceState(DEMO_PWD, product, 30, licensee, 0, lizenz))
-        Assert.Equal("Beispiel GmbH", licensee)
+        Assert.Equal("Müller GmbH", licensee)
         LicenceKeyTests.assertSameUser(user, lizenz.getUserData)
 
         Dim other As String = newProduct()
-        Assert.True(LicenceManager.writeLicenceToReg(New Licence("Beispiel GmbH", LicenceKeyTests.newUserData("ANDERER-KEY"), "AB", other), ""))
+        Assert.True(LicenceManager.writeLicenceToReg(New Licence("Müller GmbH", LicenceKeyTests.newUserData("ANDERER-KEY"), "AB", other), ""))
         Assert.Equal(LicenceManager.enumRegState.INVALID_REGISTRATION, LicenceManager.checkLicenceState(DEMO_PWD, other, 30))
         Assert.True(LicenceManager.isRegistryWritePermission())
     End Sub
