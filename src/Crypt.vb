@@ -1,7 +1,5 @@
 Option Explicit On
 
-Imports System.Security.Cryptography
-
 ''' <summary>
 ''' Ver- und Entschlüsselung im AES-128 Verfahren
 ''' </summary>

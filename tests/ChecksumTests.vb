@@ -1,6 +1,3 @@
-Imports TEAM_RegCore
-Imports Xunit
-
 Public Class ChecksumTests
 
     <Fact>

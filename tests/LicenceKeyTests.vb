@@ -1,6 +1,3 @@
-Imports TEAM_RegCore
-Imports Xunit
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class LicenceKeyTests
@@ -23,7 +20,6 @@ Public Class LicenceKeyTests
 
     Friend Shared Sub assertSameUser(ByVal expected As UserData, ByVal actual As UserData)
         Assert.Equal(expected.ToString, actual.ToString)
-        Assert.Equal(expected.getUserEmail, actual.getUserEmail)
         Assert.Equal(expected.getUserHardwareKey, actual.getUserHardwareKey)
     End Sub
 

@@ -1,6 +1,3 @@
-Imports TEAM_RegCore
-Imports Xunit
-
 Public Class RegistryTests
 
     Private Const DEMO_PWD As String = "teamVN_1"

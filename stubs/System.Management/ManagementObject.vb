@@ -5,8 +5,6 @@
 
 Option Explicit On
 
-Imports System.Runtime.InteropServices
-
 Namespace System.Management
 
     ''' <summary>
