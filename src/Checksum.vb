@@ -66,13 +66,13 @@ Public Class Checksum
     Private Function adler32(ByVal buffer() As Byte, Optional ByVal lenght As Integer = 0) As Integer
         'Größe des Buffers ermitteln, wenn lenght nicht gesetzt
         If lenght = 0 Then
-            lenght = UBound(buffer)
+            lenght = buffer.Length
         End If
 
         Dim s1 As Integer = 1
         Dim s2 As Integer
 
-        For i As Integer = 0 To lenght
+        For i As Integer = 0 To lenght - 1
             s1 = (s1 + buffer(i)) Mod ADLER32BASE
             s2 = (s1 + s2) Mod ADLER32BASE
         Next
@@ -115,18 +115,16 @@ Public Class Checksum
         If lenght <> 0 And lenght < str.Length Then
             l = lenght
         Else
-            l = str.Length - 1
+            l = str.Length
         End If
 
         'String in Bytearray umwandeln
         Dim buffer() As Byte
-        buffer = System.Text.Encoding.Default.GetBytes(str)
-
-        'Buffer auf die gewünschte Länge kürzen
-        ReDim Preserve buffer(l)
+        'Nur die gewünschte Länge des Strings umwandeln
+        buffer = System.Text.Encoding.Default.GetBytes(str.Substring(0, l))
 
         'Und nun noch die Checksumme berechnen
-        Return getChecksum(buffer, l)
+        Return getChecksum(buffer, buffer.Length)
 
     End Function
 
@@ -141,7 +139,7 @@ Public Class Checksum
     ''' Die aktuelle Position ist der Wert MemStream.Position
     ''' </remarks>
     Public Function getChecksum(ByVal memStream As System.IO.MemoryStream) As Integer
-        Return getChecksum(memStream.GetBuffer, CInt(memStream.Position) - 1)
+        Return getChecksum(memStream.GetBuffer, CInt(memStream.Position))
     End Function
 
 End Class
