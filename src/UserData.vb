@@ -123,13 +123,7 @@ Public Class UserData
             Return Space(HARDWAREKEYLENGTH)
         End If
 
-        If userHardwareKey.Length > HARDWAREKEYLENGTH Then
-            userHardwareKey = userHardwareKey.Substring(0, HARDWAREKEYLENGTH)
-        End If
-
-        userHardwareKey = userHardwareKey.PadRight(HARDWAREKEYLENGTH)
-
-        Return userHardwareKey
+        Return userHardwareKey.PadRight(HARDWAREKEYLENGTH).Substring(0, HARDWAREKEYLENGTH)
     End Function
 
     ''' <summary>Hardwareschlüssel setzen</summary>
