@@ -24,10 +24,10 @@ Public Class Encoder
     ''' Verwendung in der Lizenzierung vorgesehen.
     ''' </remarks>
     Public Shared Function encode(ByVal licenceData As Licence) As String
-        Dim licensee As String
+        Dim userDataText As String
 
         ''Alle Infos in eine Objekte kopiern''''''''''''''''''''
-        licensee = licenceData.getUserData.ToString
+        userDataText = licenceData.getUserData.ToString
         Dim userKey As String
         userKey = licenceData.getUserData.getUserHardwareKey
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -40,7 +40,7 @@ Public Class Encoder
 
         'String in den Memorystream schaufeln und eine CRC-Summe oben auf'schreiben
         Dim memStream As New System.IO.MemoryStream
-        writeStringToMemStream(memStream, licensee)
+        writeStringToMemStream(memStream, userDataText)
 
         For i As Integer = 0 To Math.Max(0, 210 - CInt(memStream.Position)) - 1
             memStream.WriteByte(CByte(Asc("0")))
