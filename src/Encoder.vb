@@ -252,15 +252,11 @@ Public Class Encoder
     ''' Konvertierung an.
     ''' </remarks>
     Private Shared Function bytesToString(ByVal bytes() As Byte, Optional ByVal offset As Integer = 0, Optional ByVal length As Integer = 0) As String
-        If length > 0 And length < bytes.Length Then
-            length = length
-        Else
+        If Not (length > 0 And length < bytes.Length) Then
             length = bytes.Length
         End If
 
-        If offset > 0 And offset < bytes.Length Then
-            offset = offset
-        Else
+        If Not (offset > 0 And offset < bytes.Length) Then
             offset = 0
         End If
 
