@@ -59,7 +59,7 @@ Public Class FormatedHexString
 
         For i As Integer = 0 To bytes.Length - 1
 
-            If (i > 0 And lineCount > 0) = True Then
+            If i > 0 And lineCount > 0 Then
                 If (i Mod lineCount = 0) Then
                     tempString = tempString & vbCrLf
                 End If
@@ -73,7 +73,7 @@ Public Class FormatedHexString
 
         Next
 
-        ByteArray2FormatedString = (tempString.Trim())
+        ByteArray2FormatedString = tempString.Trim()
 
     End Function
 
@@ -86,7 +86,7 @@ Public Class FormatedHexString
         Next
 
 
-        Return (ByteArray2FormatedString(data, lineCount))
+        Return ByteArray2FormatedString(data, lineCount)
 
 
     End Function
