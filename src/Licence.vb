@@ -77,7 +77,6 @@ Public Class Licence
         userBuffer = userBuffer.PadRight(2)
 
         getUserBuffer = userBuffer
-        Exit Function
     End Function
 
     ''' <summary>
