@@ -420,28 +420,23 @@ Public Class LicenceManager
     ''' </remarks>
     Public Shared Function isRegistryWritePermission() As Boolean
 
-        Dim regKey As Microsoft.Win32.RegistryKey
+        Dim regKey As RegistryKey
         isRegistryWritePermission = False
 
         Try
-            regKey = Nothing
             regKey = Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
 
             If regKey IsNot Nothing Then
 
                 regKey.Close()
                 isRegistryWritePermission = True
-                Exit Function
             Else
                 isRegistryWritePermission = False
             End If
 
-            Exit Function
-
         Catch ex As Exception
 
             isRegistryWritePermission = False
-            Exit Function
 
         End Try
 
