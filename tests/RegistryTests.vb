@@ -2,8 +2,10 @@ Public Class RegistryTests
 
     Private Const DEMO_PWD As String = "teamVN_1"
 
+    ' Mono's registry emulation cannot hold a key whose name begins with "/". The first 16 characters
+    ' are fixed, so the encoded key name always begins the same way; only its rest comes from the Guid.
     Private Shared Function newProduct() As String
-        Return "Registry-Test " & Guid.NewGuid().ToString
+        Return "Registry-Test Produkt " & Guid.NewGuid().ToString
     End Function
 
     <Fact>
